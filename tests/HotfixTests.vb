@@ -8,8 +8,9 @@ Public Class HotfixTests
 
     Shared Function Run(args As String, coredll As Boolean, box As String, boxes As Integer) As String
         Dim start As New ProcessStartInfo("mono", args) With {.WorkingDirectory = Root}
-        start.Environment("NOTIFY_DB") = Path.GetTempFileName()
-        File.WriteAllText(start.Environment("NOTIFY_DB"), Before)
+        Dim db = Path.GetTempFileName()
+        File.WriteAllText(db, Before)
+        start.Environment("NOTIFY_DB") = db
         If coredll Then start.Environment("LD_LIBRARY_PATH") = Root & "stubs/coredll"
         Using p = Process.Start(start)
             For i = 1 To boxes
@@ -19,7 +20,7 @@ Public Class HotfixTests
             Assert.True(p.WaitForExit(30000))
             Assert.Equal(0, p.ExitCode)
         End Using
-        Return File.ReadAllText(start.Environment("NOTIFY_DB"))
+        Return File.ReadAllText(db)
     End Function
 
     <Fact>
