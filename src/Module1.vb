@@ -84,7 +84,7 @@ Module Module1
         Public Shared Sub Deactivate()
             ' InvalidEventType exception if Event <> 0 - Non-zero event type
             Try
-                bRet = CeRunAppAtEvent(AppPath, 0)
+                bRet = CeRunAppAtEvent(AppPath, NOTIFICATION_EVENT_NONE)
             Catch
                 MsgBox(Err.Description())
             End Try
