@@ -7,7 +7,7 @@
 int CeRunAppAtEvent(const char *app, int event)
 {
     const char *path = getenv("NOTIFY_DB");
-    char *buf = calloc(1, 1), *line;
+    char *buf, *line;
     size_t len = strlen(app), n = 0;
     FILE *f;
     if (!path)
@@ -18,6 +18,7 @@ int CeRunAppAtEvent(const char *app, int event)
         n = fprintf(f, "%s\t%d\n", app, event) > 0;
         return !fclose(f) && n;
     }
+    buf = calloc(1, 1);
     if ((f = fopen(path, "r"))) {
         fseek(f, 0, SEEK_END);
         n = ftell(f);
